@@ -1,6 +1,5 @@
 Imports System.Collections.Generic
 Imports Microsoft.Office.Interop
-Imports ElnetoInterfaceEngine.IModuleAPI
 Imports ElnetoInterfaceEngine.EventSelectors
 Imports ElnetoInterfaceEngine.Common
 Imports ElnetoShared
