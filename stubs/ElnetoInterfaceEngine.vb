@@ -48,3 +48,67 @@ Namespace ElnetoInterfaceEngine
     End Module
 
 End Namespace
+
+Namespace ElnetoInterfaceEngine
+
+    ''' <summary>
+    ''' The engine's stand-in: it keeps the modules' subscriptions, hands them Outlook's reminders,
+    ''' writes their log lines and sends their mail to standard output, and keeps the mails it sent.
+    ''' </summary>
+    Public Class CEngine
+        Implements IEngineAPI
+
+        Private ReadOnly m_subscriptions As New List(Of KeyValuePair(Of IModuleAPI, EventSelectors.EventSelectorType))
+        Private m_highImportance As Boolean
+        Private m_deleteAfterSend As Boolean
+
+        Public ReadOnly Property SentMails As New List(Of SentMail)
+
+        Public Sub YSSubscribeToItemEvent(ByVal theModule As IModuleAPI, ByVal selector As EventSelectors.EventSelectorType, ByVal folderEntryId As String, ByVal folderStoreId As String) Implements IEngineAPI.YSSubscribeToItemEvent
+            m_subscriptions.Add(New KeyValuePair(Of IModuleAPI, EventSelectors.EventSelectorType)(theModule, selector))
+        End Sub
+
+        ''' <summary>Hands the item to every module subscribed to TASK_REMINDER, as Outlook's reminder does.</summary>
+        Public Sub RaiseReminder(ByVal item As Object)
+            For Each subscription In m_subscriptions.ToArray()
+                If subscription.Value = EventSelectors.EventSelectorType.TASK_REMINDER Then
+                    subscription.Key.YSItemEvent(EventSelectors.EventSelectorType.TASK_REMINDER, item, False, "", "")
+                End If
+            Next
+        End Sub
+
+        Public Sub WriteToLog(ByVal theModule As IModuleAPI, ByVal functionName As String, ByVal message As String) Implements IEngineAPI.WriteToLog
+            Console.WriteLine("[" & theModule.RegistryName & "] " & functionName & ": " & message)
+        End Sub
+
+        Public Sub YSSendMessageToModule(ByVal moduleName As String, ByVal message As String) Implements IEngineAPI.YSSendMessageToModule
+            If moduleName = "engine" AndAlso message = "SendWithHighImportance" Then
+                m_highImportance = True
+            ElseIf moduleName = "engine" AndAlso message = "DeleteAfterSend" Then
+                m_deleteAfterSend = True
+            Else
+                Console.WriteLine("Message to " & moduleName & ": " & message)
+            End If
+        End Sub
+
+        Public Sub YSSendEmail(ByVal recipients As String, ByVal subject As String, ByVal body As String) Implements IEngineAPI.YSSendEmail
+            SentMails.Add(New SentMail With {.Recipients = recipients, .Subject = subject, .Body = body, .HighImportance = m_highImportance, .DeleteAfterSend = m_deleteAfterSend})
+            Console.WriteLine("---- Mail to " & recipients & ", subject '" & subject & "'")
+            If m_highImportance Then Console.WriteLine("(high importance)")
+            If m_deleteAfterSend Then Console.WriteLine("(delete after send)")
+            Console.Write(body.Replace(vbCrLf, vbLf))
+            Console.WriteLine("----")
+            m_highImportance = False
+            m_deleteAfterSend = False
+        End Sub
+    End Class
+
+    Public Class SentMail
+        Public Property Recipients As String
+        Public Property Subject As String
+        Public Property Body As String
+        Public Property HighImportance As Boolean
+        Public Property DeleteAfterSend As Boolean
+    End Class
+
+End Namespace
