@@ -478,24 +478,23 @@ CatchAll:
                         If nOtherStuff Then
                             ' Items of any other type may lack Subject, Importance, Categories or
                             ' body. Errors here are ignored so the message is still sent, and the
-                            ' normal handler is restored at the end of this block.
+                            ' normal handler is restored at the end of this block. Resume Next
+                            ' enters an If whose test fails, so each line that is added reads the
+                            ' property itself, and importance is a Select Case, which it skips.
                             On Error Resume Next
 
                             bSendingEmail = True
 
                             If item.Subject <> "" Then
                                 strSubject = item.Subject
-                                strBodyToSend = strBodyToSend & "Subject: " & strSubject & vbCrLf
+                                strBodyToSend = strBodyToSend & "Subject: " & item.Subject & vbCrLf
                             End If
-                            If item.Importance <> Outlook.OlImportance.olImportanceNormal Then
-                                If item.Importance = Outlook.OlImportance.olImportanceHigh Then
+                            Select Case item.Importance
+                                Case Outlook.OlImportance.olImportanceHigh
                                     strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(31)) & vbCrLf
-                                Else
-                                    If item.Importance = Outlook.OlImportance.olImportanceLow Then
-                                        strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(32)) & vbCrLf
-                                    End If
-                                End If
-                            End If
+                                Case Outlook.OlImportance.olImportanceLow
+                                    strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(32)) & vbCrLf
+                            End Select
                             If item.Categories <> "" Then
                                 strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(33)) & item.Categories & vbCrLf
                             End If

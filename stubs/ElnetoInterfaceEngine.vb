@@ -65,7 +65,9 @@ Namespace ElnetoInterfaceEngine
         Public ReadOnly Property SentMails As New List(Of SentMail)
 
         Public Sub YSSubscribeToItemEvent(ByVal theModule As IModuleAPI, ByVal selector As EventSelectors.EventSelectorType, ByVal folderEntryId As String, ByVal folderStoreId As String) Implements IEngineAPI.YSSubscribeToItemEvent
-            m_subscriptions.Add(New KeyValuePair(Of IModuleAPI, EventSelectors.EventSelectorType)(theModule, selector))
+            ' A module subscribes again each time an explorer opens; it is kept once.
+            Dim subscription As New KeyValuePair(Of IModuleAPI, EventSelectors.EventSelectorType)(theModule, selector)
+            If Not m_subscriptions.Contains(subscription) Then m_subscriptions.Add(subscription)
         End Sub
 
         ''' <summary>Hands the item to every module subscribed to TASK_REMINDER, as Outlook's reminder does.</summary>

@@ -4,8 +4,9 @@
 Namespace Redemption
 
     <System.Runtime.InteropServices.ProgId("SSOutlook.SSMAPIUtils")> Public Class MAPIUtils
-        ''' <summary>Releases the MAPI session; the stand-in opens none, so there is nothing to free.</summary>
+        ''' <summary>Releases the MAPI session; the stand-in opens none, so it only says that it ran.</summary>
         Public Sub Cleanup()
+            Console.WriteLine("[Redemption] MAPIUtils.Cleanup")
         End Sub
     End Class
 
