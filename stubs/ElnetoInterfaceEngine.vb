@@ -1,6 +1,6 @@
 ' Stand-in for the engine that hosts the module inside Outlook, a host program that is not rebuilt
-' here: the interfaces between the engine and its modules, the event selectors, and the helper that
-' names an Outlook item's type.
+' here: the interfaces between the engine and its modules, the event selectors, the helper that
+' names an Outlook item's type, and CEngine, a plain stand-in for the engine itself.
 
 Namespace ElnetoInterfaceEngine
 
@@ -46,10 +46,6 @@ Namespace ElnetoInterfaceEngine
             Return TypeName(item)
         End Function
     End Module
-
-End Namespace
-
-Namespace ElnetoInterfaceEngine
 
     ''' <summary>
     ''' The engine's stand-in: it keeps the modules' subscriptions, hands them Outlook's reminders,
