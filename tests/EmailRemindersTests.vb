@@ -251,7 +251,7 @@ Public Class EmailRemindersTests
 
     <Fact>
     Public Sub ErrorsNameTheLineTheyHappenAt()
-        Dim reminders As IModuleAPI = StartedModule()
+        StartedModule()
         m_engine.RaiseReminder(New Unparsed.MailItem)
         m_engine.RaiseReminder(New Unparsed.TaskItem)
         Setting("LimitWanted", "1")
