@@ -117,7 +117,7 @@ CatchAll:
         ' An error here, for example in the Redemption cleanup, skips the log entry and the
         ' clearing of the fields below.
         szMsg = "Error ocurred during shutdown.  Reason: " & Err.Description
-        YSUtil_MsgBox(szMsg, MsgBoxResult.Ok, "EmailReminders.YSShutdown")
+        YSUtil_MsgBox(szMsg, vbOKOnly, "EmailReminders.YSShutdown")
     End Function
 
     Private Function IModuleAPI_YSSendMessage(ByRef theMessage As String) As String Implements ElnetoInterfaceEngine.IModuleAPI.YSSendMessage
@@ -130,7 +130,7 @@ CatchAll:
 
 CatchAll:
         szMsg = "Error occurred.  Reason: " & Err.Description
-        YSUtil_MsgBox(szMsg, MsgBoxResult.Ok, "EmailReminders.SendMessage")
+        YSUtil_MsgBox(szMsg, vbOKOnly, "EmailReminders.SendMessage")
     End Function
 
     Private Function IModuleAPI_YSExplorerOpen(ByVal explorer As Outlook.Explorer) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSExplorerOpen
