@@ -262,7 +262,7 @@ CatchAll:
                     strBodyToSend = strBodyToSend & "Location: " & objAppt.Location & vbCrLf
                 End If
                 If objAppt.Subject <> "" Then
-                    strSubject = CStr(objAppt.Subject)
+                    strSubject = objAppt.Subject
                     strBodyToSend = strBodyToSend & "Subject: " & strSubject & vbCrLf
                 End If
                 ' Normal importance adds nothing. Only High or Low produce a line.
@@ -406,70 +406,70 @@ CatchAll:
                             If objContact.FullName <> "" Then
                                 ' Contact labels come from the language strings by id, from 15 to
                                 ' 34. Other item types use fixed English labels instead.
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(15)) & objContact.FullName & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "15") & objContact.FullName & vbCrLf
                             End If
                             If objContact.CompanyName <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(16)) & objContact.CompanyName & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "16") & objContact.CompanyName & vbCrLf
                             End If
                             ' Only addresses of type SMTP are listed. Exchange-style entries are
                             ' left out.
                             If objContact.Email1AddressType = "SMTP" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(17)) & objContact.Email1Address & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "17") & objContact.Email1Address & vbCrLf
                             End If
                             If objContact.Email2AddressType = "SMTP" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(18)) & objContact.Email2Address & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "18") & objContact.Email2Address & vbCrLf
                             End If
                             If objContact.Email3AddressType = "SMTP" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(19)) & objContact.Email3Address & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "19") & objContact.Email3Address & vbCrLf
                             End If
                             If objContact.AssistantTelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(20)) & objContact.AssistantTelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "20") & objContact.AssistantTelephoneNumber & vbCrLf
                             End If
                             If objContact.Business2TelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(21)) & objContact.Business2TelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "21") & objContact.Business2TelephoneNumber & vbCrLf
                             End If
                             If objContact.BusinessTelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(22)) & objContact.BusinessTelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "22") & objContact.BusinessTelephoneNumber & vbCrLf
                             End If
                             If objContact.CallbackTelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(23)) & objContact.CallbackTelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "23") & objContact.CallbackTelephoneNumber & vbCrLf
                             End If
                             If objContact.CarTelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(24)) & objContact.CarTelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "24") & objContact.CarTelephoneNumber & vbCrLf
                             End If
                             If objContact.CompanyMainTelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(25)) & objContact.CompanyMainTelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "25") & objContact.CompanyMainTelephoneNumber & vbCrLf
                             End If
                             If objContact.HomeTelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(26)) & objContact.HomeTelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "26") & objContact.HomeTelephoneNumber & vbCrLf
                             End If
                             If objContact.MobileTelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(27)) & objContact.MobileTelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "27") & objContact.MobileTelephoneNumber & vbCrLf
                             End If
                             If objContact.PrimaryTelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(28)) & objContact.PrimaryTelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "28") & objContact.PrimaryTelephoneNumber & vbCrLf
                             End If
                             If objContact.PagerNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(29)) & objContact.PagerNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "29") & objContact.PagerNumber & vbCrLf
                             End If
                             If objContact.OtherTelephoneNumber <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(30)) & objContact.OtherTelephoneNumber & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "30") & objContact.OtherTelephoneNumber & vbCrLf
                             End If
                             If objContact.Importance <> Outlook.OlImportance.olImportanceNormal Then
                                 If objContact.Importance = Outlook.OlImportance.olImportanceHigh Then
-                                    strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(31)) & vbCrLf
+                                    strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "31") & vbCrLf
                                 Else
                                     If objContact.Importance = Outlook.OlImportance.olImportanceLow Then
-                                        strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(32)) & vbCrLf
+                                        strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "32") & vbCrLf
                                     End If
                                 End If
                             End If
                             If objContact.Categories <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(33)) & objContact.Categories & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "33") & objContact.Categories & vbCrLf
                             End If
 
                             If objContact.body <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(34)) & objContact.body & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "34") & objContact.body & vbCrLf
                             End If
 
                             objContact = Nothing
@@ -491,15 +491,15 @@ CatchAll:
                             End If
                             Select Case item.Importance
                                 Case Outlook.OlImportance.olImportanceHigh
-                                    strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(31)) & vbCrLf
+                                    strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "31") & vbCrLf
                                 Case Outlook.OlImportance.olImportanceLow
-                                    strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(32)) & vbCrLf
+                                    strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "32") & vbCrLf
                             End Select
                             If item.Categories <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(33)) & item.Categories & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "33") & item.Categories & vbCrLf
                             End If
                             If item.body <> "" Then
-                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, CStr(34)) & item.body & vbCrLf
+                                strBodyToSend = strBodyToSend & YSUtil_GetHelpForControl(m_langStrings, "34") & item.body & vbCrLf
                             End If
 
                             On Error GoTo CatchAll
@@ -551,7 +551,7 @@ CatchAll:
                         m_engine.YSSendMessageToModule("engine", "DeleteAfterSend")
                     End If
 
-                    strEmailToSubject = YSUtil_GetHelpForControl(m_langStrings, CStr(36))
+                    strEmailToSubject = YSUtil_GetHelpForControl(m_langStrings, "36")
                     ' The localized string 36 is only the default for EmailToSubject. The item
                     ' subject is joined with no separator, so "Reminder: " and "Budget" give
                     ' "Reminder: Budget".
@@ -566,7 +566,7 @@ CatchAll:
 CatchAll:
         ' After the message box, the function returns 0 like the success path, so the caller
         ' cannot tell an error from a normal return.
-        itemInfo = "Error occurred at line " & CStr(lineNum) & ".  Reason: " & Err.Description
+        itemInfo = "Error occurred at line " & lineNum & ".  Reason: " & Err.Description
         YSUtil_MsgBox(itemInfo, vbOKOnly, "EmailReminders.ProcessAlarm")
     End Function
 
