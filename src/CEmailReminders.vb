@@ -204,7 +204,7 @@ CatchAll:
 
     Private Function ProcessAlarm(ByRef item As Object) As Integer
         Dim lineNum As Integer
-        Dim itemInfo As String
+        Dim szMsg As String
         Dim objAppt As Object
         Dim objMail As Object
         Dim objTask As Object
@@ -215,7 +215,7 @@ CatchAll:
         Dim strEmailToRecipName As String
         Dim strEmailToSubject As String
         Dim bSendingEmail As Boolean
-        Dim dtNow As DateTime
+        Dim dtCutoff As DateTime
         Dim nLimitWanted As Integer
         Dim nLimitHowMany As Integer
         Dim nUseHighImportance As Integer
@@ -249,11 +249,11 @@ CatchAll:
             strTimeAlarm = objAppt.Start
 
             ' See if we alarmed within the last 10 minutes
-            dtNow = DateAdd(DateInterval.Minute, -10, Now)
+            dtCutoff = DateAdd(DateInterval.Minute, -10, Now)
             ' Only items whose time is later than ten minutes ago are sent. With Now at 9:00 the
             ' cutoff is 8:50, so an appointment starting at 8:45 is skipped, while one at 8:55 or
             ' 9:30 is sent. For appointments the test uses Start, not the reminder time.
-            If dtNow < CDate(strTimeAlarm) Then
+            If dtCutoff < CDate(strTimeAlarm) Then
                 bSendingEmail = True
                 strBodyToSend = ""
 
@@ -301,11 +301,11 @@ CatchAll:
                     ' Get the time of the alarm as a string
                     strTimeAlarm = objMail.FlagDueBy
                     ' See if the alarm time is within the last 10 minutes
-                    dtNow = DateAdd(DateInterval.Minute, -10, Now)
+                    dtCutoff = DateAdd(DateInterval.Minute, -10, Now)
                     ' Flagged mail uses FlagDueBy as its time, with the same ten-minute cutoff.
                     ' The value goes through a string and CDate, so it must come back as a date in
                     ' the current culture, or the error handler runs.
-                    If dtNow < CDate(strTimeAlarm) Then
+                    If dtCutoff < CDate(strTimeAlarm) Then
                         bSendingEmail = True
                         strBodyToSend = ""
 
@@ -351,10 +351,10 @@ CatchAll:
                         objTask.item = item
                         strTimeAlarm = objTask.ReminderTime
                         ' See if the alarm time is within the last 10 minutes
-                        dtNow = DateAdd(DateInterval.Minute, -10, Now)
+                        dtCutoff = DateAdd(DateInterval.Minute, -10, Now)
                         ' Tasks are tested on ReminderTime rather than DueDate, with the same
                         ' ten-minute cutoff as appointments and mail.
-                        If dtNow < CDate(strTimeAlarm) Then
+                        If dtCutoff < CDate(strTimeAlarm) Then
                             bSendingEmail = True
                             strBodyToSend = ""
                             If objTask.Subject <> "" Then
@@ -566,8 +566,8 @@ CatchAll:
 CatchAll:
         ' After the message box, the function returns 0 like the success path, so the caller
         ' cannot tell an error from a normal return.
-        itemInfo = "Error occurred at line " & lineNum & ".  Reason: " & Err.Description
-        YSUtil_MsgBox(itemInfo, vbOKOnly, "EmailReminders.ProcessAlarm")
+        szMsg = "Error occurred at line " & lineNum & ".  Reason: " & Err.Description
+        YSUtil_MsgBox(szMsg, vbOKOnly, "EmailReminders.ProcessAlarm")
     End Function
 
     '----------------------------------------------------------------------------------------------
